@@ -203,7 +203,7 @@ Public Function UpdateCustomerGPS(ByVal strSalesrepCode As String, ByVal strCust
 
         Try
             With objCommSvr
-                .UpdateCustGPS(strSalesrepCode, strCustCode, strLagtitude, strLongitude, strDate)
+                UpdateCustomerGPS = .UpdateCustGPS(strSalesrepCode, strCustCode, strLagtitude, strLongitude, strDate)
 
             End With
         Catch ex As Exception
@@ -876,7 +876,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Try
             If System.IO.File.Exists(ConfigurationManager.AppSettings(strfile)) Then
                 objFileReader = System.IO.File.Open(ConfigurationManager.AppSettings(strfile), IO.FileMode.Open)
-                ReDim byte_File(objFileReader.Length)
+                ReDim byte_File(objFileReader.Length - 1)
                 objFileReader.Read(byte_File, 0, objFileReader.Length)
                 objFileReader.Close()
 
@@ -971,7 +971,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                 objCompress.CompressFolder(strDestPath & ".zip", strDestPath)
 
                 objFileReader = System.IO.File.Open(strDestPath & ".zip", IO.FileMode.Open)
-                ReDim byte_File(objFileReader.Length)
+                ReDim byte_File(objFileReader.Length - 1)
                 objFileReader.Read(byte_File, 0, objFileReader.Length)
                 objFileReader.Close()
 
