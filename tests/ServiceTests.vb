@@ -34,7 +34,7 @@ Public Class ServiceTests
         Assert.Equal(DateTime.Now.ToString("yyyy-MM-dd"), CallService("GetServerDatetime", "strDateFormat", "yyyy-MM-dd"))
 
         Dim dtServer As DateTime = DateTime.ParseExact(CallService("GetServerDatetime", "strDateFormat", ""), "yyyy/MM/dd hh:mm:ss", CultureInfo.InvariantCulture)
-        Assert.True(Math.Abs((dtServer - DateTime.Now).TotalHours Mod 12) < 0.02)
+        Assert.True(Math.Abs(Math.IEEERemainder((dtServer - DateTime.Now).TotalHours, 12)) < 0.02)
     End Sub
 
     <Fact>
