@@ -51,7 +51,7 @@ Public Module Device
 
     ' runs SQL on the service's database, values as @p0, @p1, ...
     Public Function Sql(ByVal strSQL As String, ByVal ParamArray values() As Object) As DataTable
-        Using objConn As New NpgsqlConnection("Host=127.0.0.1;Database=ws_authentication;Username=ws_user;Password=ws_pass")
+        Using objConn As New NpgsqlConnection(AppConnectionString)
             Dim objCmd As New NpgsqlCommand(strSQL, objConn)
             For i = 0 To values.Length - 1
                 objCmd.Parameters.AddWithValue("p" & i, values(i))
