@@ -52,7 +52,7 @@ Public Function HelloWorld() As String
 
         Try
             objTXNNo.ConnectionString = strConn
-            dt = objTXNNo.Get_Stk_Level(strPrdCodeFrom, strPlantCode, strStrLocCode)
+            If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then dt = objTXNNo.Get_Stk_Level(strPrdCodeFrom, strPlantCode, strStrLocCode)
             For i = 0 To dt.Rows.Count - 1
 
                 sb.Append(dt.Rows(i).Item(2).ToString())
@@ -83,7 +83,7 @@ Public Function HelloWorld() As String
                 bytFile = .GetContractListByWebService(strContractNo, strSalesrepCode)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -104,7 +104,7 @@ Public Function HelloWorld() As String
                 bytFile = .GetContractListByWebService(strContractNo, strSalesrepCode)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -151,7 +151,7 @@ Public Function HelloWorld() As String
             End With
 
         Catch ex As Exception
-            Return ex.Message
+            Return False
         Finally
             objCommSvr = Nothing
         End Try
@@ -207,7 +207,7 @@ Public Function UpdateCustomerGPS(ByVal strSalesrepCode As String, ByVal strCust
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -223,10 +223,10 @@ Public Function UpdateCustomerGPS(ByVal strSalesrepCode As String, ByVal strCust
 
         Try
             With objCommSvr
-                bytFile = .GetRecList(strSalesrepCode, strPlantCode, strStrLocCode, strPrdGrpCode, strPrdGrp4Code, strPrdCodeFrom, strPrdCodeTo)
+                If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then bytFile = .GetRecList(strSalesrepCode, strPlantCode, strStrLocCode, strPrdGrpCode, strPrdGrp4Code, strPrdCodeFrom, strPrdCodeTo)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -248,7 +248,7 @@ Public Function DownloadPO(ByVal strPONO As String) As Byte()
                 bytFile = .GetRecList2(strPONO)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -313,11 +313,11 @@ Public Function DownloadPO(ByVal strPONO As String) As Byte()
         Try
             With objCommSvr
 
-                bytFile = .DownloadTableStructure(strSalesrepCode, strView, strSQL)
+                If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then bytFile = .DownloadTableStructure(strSalesrepCode, strView, strSQL)
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -362,7 +362,7 @@ Public Function Authentication(ByVal strSalesRepCode As String, ByVal strMobileC
             Return bAuth
 
         Catch ex As Exception
-            Return ex.Message
+            Return False
         Finally
             objDec = Nothing
             objEnc = Nothing
@@ -385,7 +385,7 @@ Public Function Authentication(ByVal strSalesRepCode As String, ByVal strMobileC
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -516,7 +516,7 @@ Public Function Authentication(ByVal strSalesRepCode As String, ByVal strMobileC
         Try
             objTXNNo.ConnectionString = strConn
             objTXNNo.clsProperties.salesrep_code = strSalesrepCode
-            dt = objTXNNo.Get_Txn_No()
+            If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then dt = objTXNNo.Get_Txn_No()
             For i = 0 To dt.Rows.Count - 1
 
                 sb.Append(dt.Rows(i).Item(0).ToString() & dt.Rows(i).Item(1).ToString() & ":")
@@ -689,6 +689,10 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
         Dim objCommSvr As clsCommSvr
         Dim bAuth As String = "False"
+        strConn = "server=" & ConfigurationSettings.AppSettings("server") & ";" & _
+                  "database=" & ConfigurationSettings.AppSettings("database") & ";" & _
+                  "User ID=" & ConfigurationSettings.AppSettings("userid") & ";" & _
+                  "password=" & ConfigurationSettings.AppSettings("password")
 
         Try
 
@@ -718,14 +722,17 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
             Dim objFileReader As New System.IO.FileStream("C:\Inetpub\wwwroot\ws_Authentication\TBL_TXN_DN_10000229_20071115180000_0.zip", System.IO.FileMode.Open)
             Dim xmlr As XmlReader = New XmlTextReader("TBL_TXN_COLL_HDR_10000229_20071114140229_1.zip")
-            ReDim bytFile(objFileReader.Length)
+            ReDim bytFile(objFileReader.Length - 1)
             objFileReader.Read(bytFile, 0, objFileReader.Length)
             objFileReader.Close()
 
             objCommSvr = New clsCommSvr
             Dim strZipFileName As String = "TBL_TXN_DN_10000229_20071115180000_0.zip"
             Dim strFileName As String = "TBL_TXN_DN_10000229_20071115180000_0.xml"
-            Dim strConn As String = "server=203.0.113.20;database=MY_iFFMS_INT_V5;User ID=sa;password=YOUR_PASSWORD"
+            Dim strConn As String = "server=" & ConfigurationSettings.AppSettings("server") & ";" & _
+                                    "database=" & ConfigurationSettings.AppSettings("database") & ";" & _
+                                    "User ID=" & ConfigurationSettings.AppSettings("userid") & ";" & _
+                                    "password=" & ConfigurationSettings.AppSettings("password")
             Dim strTableName As String = "TBL_TXN_DN"
             Dim strSalesRepCode As String = "10000428"
 
@@ -753,7 +760,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Dim dt As DateTime
         Try
             If strDateFormat = "" Then
-                strDateFormat = "yyyy/MM/dd hh:mm:ss"
+                strDateFormat = "yyyy/MM/dd HH:mm:ss"
             End If
             dt = DateTime.Now()
             strTmp = dt.ToString(strDateFormat)
@@ -812,6 +819,10 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
         Dim objSTKALLC As clsSTKALLC
         Dim strResult As String = "False"
+        strConn = "server=" & ConfigurationSettings.AppSettings("server") & ";" & _
+                  "database=" & ConfigurationSettings.AppSettings("database") & ";" & _
+                  "User ID=" & ConfigurationSettings.AppSettings("userid") & ";" & _
+                  "password=" & ConfigurationSettings.AppSettings("password")
 
         Try
 
@@ -861,6 +872,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
     Public Function GetKeyValue(ByVal strKey As String) As String
 
         Dim strTmp As String = ConfigurationManager.AppSettings(strKey)
+        If LCase(strKey) Like "*userid" Or LCase(strKey) Like "*password" Then strTmp = Nothing
 
         Return strTmp
 
@@ -962,8 +974,8 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                 imgDirInfo = Nothing
                 imgDirFileInfo = Nothing
 
-                If File.Exists(strDestPath & strSalesRepCode & ".zip") Then
-                    File.Delete(strDestPath & strSalesRepCode & ".zip")
+                If File.Exists(strDestPath & ".zip") Then
+                    File.Delete(strDestPath & ".zip")
                 End If
 
                 objCompress = New clsCompress
@@ -1007,7 +1019,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
             iIndex = astrTarget.Length
             ReDim Preserve astrTarget(iIndex)
 
-            If iEnd <> 0 Then
+            If iEnd >= 0 Then
 
                 astrTarget(iIndex) = sPrimaryKey.Substring(0, iEnd)
                 sPrimaryKey = sPrimaryKey.Substring(iEnd + sDelim.Length).Trim()
@@ -1017,8 +1029,8 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                 astrTarget(iIndex) = ""
                 sPrimaryKey = sPrimaryKey.Substring(iEnd + sDelim.Length).Trim()
 
-                sPrimaryKey = ""
                 astrTarget(iIndex) = sPrimaryKey
+                sPrimaryKey = ""
 
             End If
 
@@ -1029,7 +1041,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
         Loop
 
-        If (astrTarget.Length < iTarget) Then
+        If (astrTarget.Length <= iTarget) Then
             sPrimaryKey = ""
         Else
             sPrimaryKey = astrTarget(iTarget)
@@ -1170,11 +1182,11 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Try
             With objCommSvr
 
-                bytFile = .DownloadTableStructureXML(strSalesrepCode, strView, strSQL)
+                If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then bytFile = .DownloadTableStructureXML(strSalesrepCode, strView, strSQL)
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1193,11 +1205,11 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Try
             With objCommSvr
 
-                bytFile = .DownloadCustContTableStructureXML(strSalesrepCode, strTable)
+                If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then bytFile = .DownloadCustContTableStructureXML(strSalesrepCode, strTable)
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1216,11 +1228,11 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Try
             With objCommSvr
 
-                bytFile = .DownloadCustContData(strSalesrepCode, strCustCode, strContCode, strTable)
+                If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then bytFile = .DownloadCustContData(strSalesrepCode, strCustCode, strContCode, strTable)
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1238,11 +1250,11 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Try
             With objCommSvr
 
-                bytFile = .DownloadTableStructureXMLWithZip(strSalesrepCode, strView, strSQL)
+                If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then bytFile = .DownloadTableStructureXMLWithZip(strSalesrepCode, strView, strSQL)
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1261,11 +1273,11 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Try
             With objCommSvr
 
-                bytFile = .DownloadTableStructureXMLData(strSalesrepCode, strView, strSQL)
+                If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then bytFile = .DownloadTableStructureXMLData(strSalesrepCode, strView, strSQL)
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1284,11 +1296,11 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Try
             With objCommSvr
 
-                bytFile = .DownloadTableStructureXMLDataWithZip(strSalesrepCode, strView, strSQL)
+                If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then bytFile = .DownloadTableStructureXMLDataWithZip(strSalesrepCode, strView, strSQL)
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1307,11 +1319,11 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Try
             With objCommSvr
 
-                bytFile = .DownloadTableStructureJsonData(strSalesrepCode, strView, strSQL)
+                If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then bytFile = .DownloadTableStructureJsonData(strSalesrepCode, strView, strSQL)
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1330,11 +1342,11 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Try
             With objCommSvr
 
-                bytFile = .DownloadTableStructureTextData(strSalesrepCode, strView, strSQL)
+                If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then bytFile = .DownloadTableStructureTextData(strSalesrepCode, strView, strSQL)
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1483,7 +1495,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1504,7 +1516,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1531,7 +1543,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
         Try
             objTXNNo.ConnectionString = strConn
-            dt = objTXNNo.Get_AR_PAYMENT_DTL(strInvoiceNo)
+            If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then dt = objTXNNo.Get_AR_PAYMENT_DTL(strInvoiceNo)
             For i = 0 To dt.Rows.Count - 1
 
                 sb.Append(dt.Rows(i).Item(0).ToString() & "|" &
@@ -1570,7 +1582,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
         Try
             objTXNNo.ConnectionString = strConn
-            dt = objTXNNo.Get_AR_PROCESSING_PAYMENT_DTL(strInvoiceNo)
+            If Authentication(strSalesrepCode, strUserMobileCode, strUserPassword) = True Then dt = objTXNNo.Get_AR_PROCESSING_PAYMENT_DTL(strInvoiceNo)
             For i = 0 To dt.Rows.Count - 1
 
                 sb.Append(dt.Rows(i).Item(0).ToString() & "|" &
@@ -1603,7 +1615,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                 bytFile = .GetTODetailByWebService(strSalesrepCode, strToNo)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1625,7 +1637,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                 bytFile = .GetTOCustDetailByWebService(strSalesrepCode, strCustCode)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1647,7 +1659,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                 bytFile = .GetTOCustShipToAddrByWebService(strSalesrepCode, strCustCode)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1669,7 +1681,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                 bytFile = .GetTOCustContAcctByWebService(strSalesrepCode, strCustCode)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1691,7 +1703,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                 bytFile = .GetTOOrdDtlByWebService(strSalesrepCode, strOrdRefNo)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1713,7 +1725,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                 bytFile = .GetTOOrdHdrByWebService(strSalesrepCode, strOrdRefNo)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1735,7 +1747,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                 bytFile = .GetTOOrdImagesByWebService(strSalesrepCode, strOrdRefNo)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try
@@ -1757,7 +1769,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                 bytFile = .GetTOOrdOTCAddrByWebService(strSalesrepCode, strOrdRefNo)
             End With
         Catch ex As Exception
-            MsgBox(ex.Message)
+            Throw New Exception(ex.Message)
         Finally
             objCommSvr = Nothing
         End Try

@@ -18,7 +18,7 @@ Public Class DownloadTests
     Public Sub DownloadStock_GivesThePlantsStockInTheRangeAndGroups()
         Dim strPlant As String = NewCode("PL")
         Sql("INSERT INTO TBL_MST_STOCK (plant_code, strloc_code, prd_code, prd_grp_code, avai_stock) VALUES (@p0, 'L1', 'P1', 'G1', 1), (@p0, 'L1', 'P2', 'G2', 2), (@p0, 'L1', 'P9', 'G1', 9), (@p0, 'L2', 'P1', 'G1', 5)", strPlant)
-        Dim args() As Object = {"strSalesrepCode", "R1", "strUserMobileCode", "M1", "strUserPassword", "ws_pass", "strPlantCode", strPlant, "strStrLocCode", "L1",
+        Dim args() As Object = {"strSalesrepCode", NewDeviceUser(), "strUserMobileCode", "M1", "strUserPassword", "ws_pass", "strPlantCode", strPlant, "strStrLocCode", "L1",
                                 "strPrdGrpCode", "", "strPrdGrp4Code", "", "strPrdCodeFrom", "P1", "strPrdCodeTo", "P5"}
 
         Assert.Equal({"P1", "P2"}, ReadRows(CallForBytes("DownloadStock", args)).Rows.Cast(Of DataRow).Select(Function(dr) dr("prd_code")).OrderBy(Function(str) str))
@@ -36,7 +36,7 @@ Public Class DownloadTests
 
     <Fact>
     Public Sub TableDownloads_GiveTheRepsRowsInTheirOwnForm()
-        Dim strRep As String = NewCode("R")
+        Dim strRep As String = NewDeviceUser()
         Dim strOtherRep As String = NewCode("R")
         Sql("INSERT INTO TBL_ADM_TXN_NO (salesrep_code, txn_type, txn_no) VALUES (@p0, 'DN', '1001'), (@p0, 'SO', '2002'), (@p1, 'CO', '3003')", strRep, strOtherRep)
         Dim args() As Object = {"strSalesrepCode", strRep, "strUserMobileCode", "M1", "strUserPassword", "ws_pass", "strTable", "", "strView", "TBL_ADM_TXN_NO", "strSQL", ""}
@@ -64,6 +64,11 @@ Public Class DownloadTests
 
         args(11) = "SELECT txn_no FROM TBL_ADM_TXN_NO WHERE salesrep_code = '" & strOtherRep & "'"
         Assert.Equal({"3003"}, ReadRows(CallForBytes("DownloadData", args)).Rows.Cast(Of DataRow).Select(Function(dr) dr("txn_no")))
+
+        ' nothing without the device user's password
+        args(5) = "wrong"
+        Assert.Null(CallService("Download", args))
+        Assert.Null(CallService("DownloadData", args))
     End Sub
 
     ' the one entry of a zip
@@ -85,7 +90,7 @@ Public Class DownloadTests
     Public Sub DownloadCustCont_GivesTheTablesStructureAndTheContactsRows()
         Dim strCust As String = NewCode("CU")
         Sql("INSERT INTO TBL_MST_CUST_CONT (cust_code, cont_code) VALUES (@p0, 'C1'), (@p0, 'C2')", strCust)
-        Dim args() As Object = {"strSalesrepCode", "R1", "strUserMobileCode", "M1", "strUserPassword", "ws_pass"}
+        Dim args() As Object = {"strSalesrepCode", NewDeviceUser(), "strUserMobileCode", "M1", "strUserPassword", "ws_pass"}
 
         Assert.Contains("name=""cont_code""", Encoding.UTF8.GetString(CallForBytes("DownloadCustContTableStructure", args.Concat({"strTable", "TBL_MST_CUST_CONT"}).ToArray())))
         Dim dt As DataTable = ReadRows(CallForBytes("DownloadCustContData", args.Concat({"strCustCode", strCust, "strContCode", "C2", "strTable", "TBL_MST_CUST_CONT"}).ToArray()))

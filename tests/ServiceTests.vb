@@ -33,8 +33,8 @@ Public Class ServiceTests
     Public Sub GetServerDatetime_UsesTheFormatOrItsDefault()
         Assert.Equal(DateTime.Now.ToString("yyyy-MM-dd"), CallService("GetServerDatetime", "strDateFormat", "yyyy-MM-dd"))
 
-        Dim dtServer As DateTime = DateTime.ParseExact(CallService("GetServerDatetime", "strDateFormat", ""), "yyyy/MM/dd hh:mm:ss", CultureInfo.InvariantCulture)
-        Assert.True(Math.Abs(Math.IEEERemainder((dtServer - DateTime.Now).TotalHours, 12)) < 0.02)
+        Dim dtServer As DateTime = DateTime.ParseExact(CallService("GetServerDatetime", "strDateFormat", ""), "yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture)
+        Assert.True(Math.Abs((dtServer - DateTime.Now).TotalMinutes) < 1)
     End Sub
 
     <Fact>
@@ -47,6 +47,7 @@ Public Class ServiceTests
     Public Sub GetVersionAndGetKeyValue_ReadTheSettings()
         Assert.Equal("1.5", CallService("GetVersion", "Application", "AndroidVersion"))
         Assert.Equal("update/ws_Authentication.apk", CallService("GetKeyValue", "strKey", "AndroidUpdate"))
+        Assert.Null(CallService("GetKeyValue", "strKey", "password"))
     End Sub
 
     <Fact>

@@ -30,8 +30,9 @@ Public Class UploadTests
     Public Sub SendFile_InsertsTheRowsOnlyWhenTheLengthMatches()
         Dim strRep As String = NewCode("R")
         Dim bytZip() As Byte = ZipOfTwoDNs(strRep)
+        ' the connection string names another database: the rows go into the service's own
         Dim args() As Object = {"bytFile", bytZip, "lngFileLen", bytZip.Length + 1, "strSalesRepCode", strRep, "strTableName", "TBL_TXN_DN",
-                                "strConn", AppConnectionString, "strFileName", "DN.xml", "strZipFileName", "DN.zip"}
+                                "strConn", AppConnectionString.Replace("ws_authentication", "postgres"), "strFileName", "DN.xml", "strZipFileName", "DN.zip"}
 
         Assert.Equal("False", CallService("SendFile", args))
         Assert.Equal(0, Sql("SELECT dn_no FROM TBL_TXN_DN WHERE salesrep_code = @p0", strRep).Rows.Count)
