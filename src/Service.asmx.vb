@@ -20,9 +20,9 @@ Imports System.Configuration
 
     <WebMethod()> _
 Public Function HelloWorld() As String
-        Dim lines As Array = File.ReadAllLines("d:\test.txt")
+        Dim lines() As String = File.ReadAllLines("d:\test.txt")
         File.WriteAllText("d:\test.txt", "")
-        For i = 0 To lines.Length() - 1
+        For i = 0 To lines.Length - 1
             If i = lines.Length - 1 Then
                 File.AppendAllText("d:\test.txt", lines(i))
             Else
@@ -133,7 +133,7 @@ Public Function HelloWorld() As String
     Public Function VerifyManagerLogin(ByVal strUserID As String, ByVal strPassword As String) As Boolean
 
         Dim objCommSvr As clsCommSvr
-        Dim bAuth As Boolean = "False"
+        Dim bAuth As Boolean = False
         Dim strADMConnectionstring As String
 
         strADMConnectionstring = "server=" & ConfigurationSettings.AppSettings("server") & ";" & _
@@ -1467,7 +1467,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
     <WebMethod()> _
      Public Function SaveUserDevicePushToken(ByVal strSalesrepCode As String, ByVal strTeamCode As String, ByVal strDeviceToken As String, ByVal strDeviceName As String, ByVal strDeviceVersion As String, ByVal strDeviceId As String, ByVal strDeviceType As String) As Boolean
-        Dim objCommSvr As Object = New clsCommSvr
+        Dim objCommSvr As New clsCommSvr
         Dim strReturn As String = "False"
 
         Try
@@ -1500,7 +1500,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
             objCommSvr = Nothing
         End Try
 
-        Return (strReturn)
+        Return strReturn
     End Function
 
     <WebMethod()> _
@@ -1521,7 +1521,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
             objCommSvr = Nothing
         End Try
 
-        Return (strReturn)
+        Return strReturn
     End Function
 
     <WebMethod()>
