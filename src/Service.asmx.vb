@@ -164,7 +164,7 @@ Public Function HelloWorld() As String
     Public Function SendImageFile(ByVal bytFileB64string As String, ByVal strTxnNo As String, ByVal strCatCode As String, ByVal strSubCatCode As String) As String
 
         Dim objCommSvr As clsCommSvr
-        Dim bAuth As String = "False"
+        Dim strResult As String = "False"
         Dim strADMConnectionstring As String
 
         strADMConnectionstring = "server=" & ConfigurationSettings.AppSettings("server") & ";" & _
@@ -179,7 +179,7 @@ Public Function HelloWorld() As String
 
             With objCommSvr
 
-                bAuth = .UploadImage(bytFileB64string, strADMConnectionstring, strTxnNo, strCatCode, strSubCatCode)
+                strResult = .UploadImage(bytFileB64string, strADMConnectionstring, strTxnNo, strCatCode, strSubCatCode)
 
             End With
 
@@ -189,7 +189,7 @@ Public Function HelloWorld() As String
             objCommSvr = Nothing
         End Try
 
-        Return bAuth
+        Return strResult
 
     End Function
 
@@ -336,7 +336,7 @@ Public Function Authentication(ByVal strSalesRepCode As String, ByVal strMobileC
         Dim objPDAUsrQ As clsPDAUserQuery
 
         Dim strEncryptedPwd As String = ""
-        Dim strADMConnectionString As String = ""
+        Dim strCommSetting As String = ""
 
         Try
             objPDAUsrQ = New clsPDAUserQuery
@@ -349,7 +349,7 @@ Public Function Authentication(ByVal strSalesRepCode As String, ByVal strMobileC
 
             If dtPwd.Rows.Count > 0 Then
                 strEncryptedPwd = dtPwd.Rows(0).Item("pwd").ToString
-                strADMConnectionString = dtPwd.Rows(0).Item("comm_svr_setting_code").ToString
+                strCommSetting = dtPwd.Rows(0).Item("comm_svr_setting_code").ToString
 
                 objDec = New clsDecryption
                 If strPwd = objDec.TripleDESDecrypt(strEncryptedPwd) Then
@@ -405,7 +405,7 @@ Public Function Authentication(ByVal strSalesRepCode As String, ByVal strMobileC
 
         Dim strEncryptedPwd As String = ""
         Dim strTmp As String = ""
-        Dim strADMConnectionString As String = ""
+        Dim strCommSetting As String = ""
 
         Try
             objPDAUsrQ = New clsPDAUserQuery
@@ -418,15 +418,15 @@ Public Function Authentication(ByVal strSalesRepCode As String, ByVal strMobileC
 
             If dtPwd.Rows.Count > 0 Then
                 strEncryptedPwd = dtPwd.Rows(0).Item("pwd").ToString
-                strADMConnectionString = dtPwd.Rows(0).Item("comm_svr_setting_code").ToString
+                strCommSetting = dtPwd.Rows(0).Item("comm_svr_setting_code").ToString
 
                 objDec = New clsDecryption
                 If strPwd = objDec.TripleDESDecrypt(strEncryptedPwd) Then
 
                     objEnc = New clsEncryption
 
-                    If Not IsDBNull(GetEncryptedPwdAndroid(strADMConnectionString)) Then
-                        strTmp = GetEncryptedPwdAndroid(strADMConnectionString)
+                    If Not IsDBNull(GetEncryptedPwdAndroid(strCommSetting)) Then
+                        strTmp = GetEncryptedPwdAndroid(strCommSetting)
                     End If
                 End If
             Else
@@ -456,7 +456,7 @@ Public Function Authentication(ByVal strSalesRepCode As String, ByVal strMobileC
 
         Dim strEncryptedPwd As String = ""
         Dim strTmp As String = ""
-        Dim strADMConnectionString As String = ""
+        Dim strCommSetting As String = ""
 
         Try
             objPDAUsrQ = New clsPDAUserQuery
@@ -469,15 +469,15 @@ Public Function Authentication(ByVal strSalesRepCode As String, ByVal strMobileC
 
             If dtPwd.Rows.Count > 0 Then
                 strEncryptedPwd = dtPwd.Rows(0).Item("pwd").ToString
-                strADMConnectionString = dtPwd.Rows(0).Item("comm_svr_setting_code").ToString
+                strCommSetting = dtPwd.Rows(0).Item("comm_svr_setting_code").ToString
 
                 objDec = New clsDecryption
                 If strPwd = objDec.TripleDESDecrypt(strEncryptedPwd) Then
 
                     objEnc = New clsEncryption
 
-                    If Not IsDBNull(GetEncryptedPwdAndroid(strADMConnectionString)) Then
-                        strTmp = GetEncryptedPwdAndroid(strADMConnectionString)
+                    If Not IsDBNull(GetEncryptedPwdAndroid(strCommSetting)) Then
+                        strTmp = GetEncryptedPwdAndroid(strCommSetting)
                     End If
                 End If
             Else
@@ -688,7 +688,7 @@ Public Function Authentication(ByVal strSalesRepCode As String, ByVal strMobileC
 Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVal strSalesRepCode As String, ByVal strTableName As String, ByVal strConn As String, ByVal strFileName As String, ByVal strZipFileName As String) As String
 
         Dim objCommSvr As clsCommSvr
-        Dim bAuth As String = "False"
+        Dim strResult As String = "False"
         strConn = "server=" & ConfigurationSettings.AppSettings("server") & ";" & _
                   "database=" & ConfigurationSettings.AppSettings("database") & ";" & _
                   "User ID=" & ConfigurationSettings.AppSettings("userid") & ";" & _
@@ -715,7 +715,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
     Public Function TestSendFile() As String
 
         Dim objCommSvr As clsCommSvr
-        Dim bAuth As String = "False"
+        Dim strResult As String = "False"
 
         Try
             Dim bytFile() As Byte
@@ -913,7 +913,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Dim imgDirFileInfo() As FileInfo = Nothing
         Dim objFileReader As FileStream = Nothing
         Dim strADMImgPath As String = ""
-        Dim strADMConnectionString As String = ""
+        Dim strCommSetting As String = ""
         Dim strAppConnectionString As String = ""
         Dim strSQL As String = ""
         Dim byte_File() As Byte
@@ -926,7 +926,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         Try
 
             dtPwd = objPDAUsrQ.GetPwd()
-            strADMConnectionString = dtPwd.Rows(0)("comm_svr_setting_code")
+            strCommSetting = dtPwd.Rows(0)("comm_svr_setting_code")
 
             strAppConnectionString = "server=" & ConfigurationManager.AppSettings("server") & ";" & _
                                       "database=" & ConfigurationManager.AppSettings("database") & ";" & _
@@ -934,7 +934,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
                                       "password=" & ConfigurationManager.AppSettings("password")
 
             ' Retrieve ADM setting code path
-            strSQL = "select isNULL(img_path,'') as img_path from TBL_ADM_COMM_SVR_SETTING where comm_svr_setting_code = '" & Replace(strADMConnectionString, "'", "''") & "'"
+            strSQL = "select isNULL(img_path,'') as img_path from TBL_ADM_COMM_SVR_SETTING where comm_svr_setting_code = '" & Replace(strCommSetting, "'", "''") & "'"
             objDB = New clsDB()
 
             With objDB
@@ -1057,7 +1057,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
         ' WebService Name Space: cor_CommSvr
         ' Scopes: INSERT IN Tbl_adm_sync_Android
         Dim objCommSvr As clsCommSvr
-        Dim bAuth As String = "False"
+        Dim strResult As String = "False"
 
         Try
 
@@ -1065,7 +1065,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
             With objCommSvr
 
-                bAuth = .ADM_SYNC_INSERT_ANDROID(salesrep_code, start_date, action, table_name, version)
+                strResult = .ADM_SYNC_INSERT_ANDROID(salesrep_code, start_date, action, table_name, version)
 
             End With
 
@@ -1075,7 +1075,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
             objCommSvr = Nothing
         End Try
 
-        Return bAuth
+        Return strResult
     End Function
 
     <WebMethod()> _
@@ -1083,7 +1083,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
         ' WebService Name Space: cor_CommSvr
         Dim objCommSvr As clsCommSvr
-        Dim bAuth As String = "False"
+        Dim strResult As String = "False"
 
         Try
 
@@ -1091,7 +1091,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
             With objCommSvr
 
-                bAuth = .ADM_SYNC_UPDATE_ANDROID(salesrep_code, end_date, start_date, action, table_name, version)
+                strResult = .ADM_SYNC_UPDATE_ANDROID(salesrep_code, end_date, start_date, action, table_name, version)
 
             End With
 
@@ -1101,7 +1101,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
             objCommSvr = Nothing
         End Try
 
-        Return bAuth
+        Return strResult
     End Function
 
     <WebMethod()> _
@@ -1437,7 +1437,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
     Public Function SendImageSOHdrFile(ByVal bytFileB64string As String, ByVal strTxnNo As String) As String
 
         Dim objCommSvr As clsCommSvr
-        Dim bAuth As String = "False"
+        Dim strResult As String = "False"
         Dim strADMConnectionstring As String
 
         strADMConnectionstring = "server=" & ConfigurationSettings.AppSettings("server") & ";" & _
@@ -1451,7 +1451,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
 
             With objCommSvr
 
-                bAuth = .GenerateSOHeaderImageUpload(bytFileB64string, strADMConnectionstring, strTxnNo)
+                strResult = .GenerateSOHeaderImageUpload(bytFileB64string, strADMConnectionstring, strTxnNo)
 
             End With
 
@@ -1461,7 +1461,7 @@ Public Function SendFile(ByVal bytFile() As Byte, ByVal lngFileLen As Long, ByVa
             objCommSvr = Nothing
         End Try
 
-        Return bAuth
+        Return strResult
 
     End Function
 
